@@ -1,0 +1,45 @@
+Imports Microsoft.VisualBasic
+Imports System.Web.UI.WebControls
+Imports System.Data.SqlClient
+Imports System.Web
+Imports System.Net.Mail
+Imports System.Web.UI
+Imports System.Web.UI.Page
+Imports System.Net
+
+Partial Public Class webmail
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+
+    End Sub
+
+    Protected Sub SendOrderConfirmationEmail()
+        Dim mailMessage As New MailMessage()
+        mailMessage.From = New MailAddress("onlineorder@shop.example")
+
+        ' Add recipient(s)
+        mailMessage.To.Add("recipient@mail.example")
+
+        ' Set the subject
+        mailMessage.Subject = "Order Confirmation"
+
+        Dim body As String = "SYSTEM EMAIL"
+
+        ' Set the body and enable HTML emails
+        mailMessage.Body = body
+        mailMessage.IsBodyHtml = True
+
+        ' Create an SmtpClient instance
+        Dim smtpClient As New SmtpClient("smtpout.secureserver.net")
+
+        ' Set the port if required (some SMTP servers use a different port, e.g., 587 for TLS)
+        smtpClient.Port = 465 ' For SSL/TLS
+
+        smtpClient.Credentials = New NetworkCredential("onlineorder@shop.example", "<SMTP_PASSWORD>")
+        smtpClient.EnableSsl = True
+        ' Send the email
+        smtpClient.Send(mailMessage)
+
+    End Sub
+End Class
