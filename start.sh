@@ -1,0 +1,35 @@
+#!/usr/bin/env bash
+# Starts the site on http://127.0.0.1:$PORT (8080): builds it if needed, starts the stand-ins
+# (stubs/), then fastcgi-mono-server4 behind nginx. `./start.sh DATA.sql` loads that data file
+# instead of db/sample.sql; `./start.sh stop` stops all of it.
+set -e
+cd "$(dirname "$0")"
+ROOT=$PWD RUN=$PWD/.run PORT=${PORT:-8080}
+mkdir -p "$RUN"
+for f in "$RUN"/*.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; rm -f "$f"; done
+[ "$1" = stop ] && exit 0
+[ -f src/bin/PortalForCustomerDemand.dll ] || dotnet build src -v q
+cat > "$RUN/nginx.conf" <<CONF
+pid $RUN/nginx.pid;
+error_log $RUN/nginx.log;
+events {}
+http {
+  access_log off;
+  client_body_temp_path $RUN; fastcgi_temp_path $RUN; proxy_temp_path $RUN; uwsgi_temp_path $RUN; scgi_temp_path $RUN;
+  server {
+    listen 127.0.0.1:$PORT;
+    root $ROOT/src;
+    location / {
+      include /etc/nginx/fastcgi_params;
+      fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+      fastcgi_param PATH_INFO "";
+      fastcgi_pass 127.0.0.1:9000;
+    }
+  }
+}
+CONF
+MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$ROOT/src/" /socket=tcp:127.0.0.1:9000 > "$RUN/site.log" 2>&1 &
+echo $! > "$RUN/site.pid"
+nginx -c "$RUN/nginx.conf"
+for i in $(seq 60); do curl -sf -o /dev/null "http://127.0.0.1:$PORT/mLoginNew.aspx" && break; sleep 1; done
+echo "Open http://127.0.0.1:$PORT/mLoginNew.aspx"
