@@ -52,8 +52,8 @@ Partial Public Class mLoginNew
                 pCompanyName = Customer.SelectedItem.ToString
                 Call Company_StationName(Customer.Text, UserName.Text)
                 pStationName = StationName.SelectedItem.ToString
-                HttpContext.Current.Session("CustomerName") = Customer.SelectedItem
-                HttpContext.Current.Session("Station") = StationName.SelectedItem
+                HttpContext.Current.Session("CustomerName") = pCompanyName
+                HttpContext.Current.Session("Station") = pStationName
                 HttpContext.Current.Session("UsrID") = UserName.Text
                 If found = True Then
                     sdrNew1.Close()
