@@ -8,8 +8,8 @@ ROOT=$PWD RUN=$PWD/.run PORT=${PORT:-8080}
 mkdir -p "$RUN"
 for f in "$RUN"/*.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; rm -f "$f"; done
 [ "$1" = stop ] && exit 0
-[ -f src/bin/PortalForCustomerDemand.dll ] || dotnet build src -v q
-[ -f stubs/SqlServerStub/bin/Debug/net10.0/SqlServerStub.dll ] || dotnet build stubs/SqlServerStub -v q
+dotnet build src -v q -nologo > "$RUN/build.log"
+dotnet build stubs/SqlServerStub -v q -nologo >> "$RUN/build.log"
 nohup dotnet stubs/SqlServerStub/bin/Debug/net10.0/SqlServerStub.dll 1433 db/schema.sql "${1:-db/sample.sql}" > "$RUN/sql.log" 2>&1 &
 echo $! > "$RUN/sql.pid"
 for i in $(seq 30); do grep -q listening "$RUN/sql.log" && break; sleep 1; done

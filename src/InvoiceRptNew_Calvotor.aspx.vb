@@ -151,7 +151,8 @@ Public Class CustomerDemandPage
         ClientScript.RegisterClientScriptBlock(Me.[GetType](), "alert", stb.ToString())
     End Sub
     Private Sub SaveData(ByVal action As String)
-
+        Mastertable(action)
+        Detailtable(action)
     End Sub
     Private Sub Mastertable(ByVal action As String)
         Dim strstation As String = login_Station.Text
@@ -161,7 +162,7 @@ Public Class CustomerDemandPage
                 command.CommandType = CommandType.Text
                 command.CommandText = "SP_Inst_Master_Trans"
 
-                strQuery &= " exec SP_Inst_Master_Trans @TrandsType='I', @OrderNo=0,@ODate='" & SqlText(dtp_DocDate.Text) & "',@DeliveryDate='" & SqlText(dtp_DeliveryDate.Text) & "',@CardCode='" & SqlText(Right(login_Company.Text.Trim, 6)) & "',@CardName='" & SqlText(login_Company.Text.Substring(9, Len(pCompanyName) - 9)) & "',@Station='" & SqlText(login_Station.Text.Substring(14, Len(strstation) - 14)) & "',@Downloaded=0,@UserId='" & SqlText(login_user.Text) & "',@CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
+                strQuery &= " exec SP_Inst_Master_Trans @TrandsType='I', @OrderNo=0,@ODate='" & SqlText(dtp_DocDate.Text) & "',@DeliveryDate='" & SqlText(dtp_DeliveryDate.Text) & "',@CardCode='" & SqlText(StrCardcode) & "',@CardName='" & SqlText(login_Company.Text) & "',@Station='" & SqlText(login_Station.Text) & "',@Downloaded=0,@UserId='" & SqlText(login_user.Text) & "',@CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
                 strQuery += vbCrLf
             End Using
             Dim rdr As SqlDataReader = RunQry(strQuery)
@@ -195,7 +196,7 @@ Public Class CustomerDemandPage
             Using command As New SqlCommand()
                 command.CommandType = CommandType.Text
                 command.CommandText = "SP_Inst_Master_Trans"
-                strQuery &= " exec SP_Inst_Master_Trans @TrandsType='U', @OrderNo='" & SqlText(OrderNo) & "',@ODate='" & SqlText(dtp_DocDate.Text) & "',@DeliveryDate='" & SqlText(dtp_DeliveryDate.Text) & "',@CardCode='" & SqlText(Right(login_Company.Text.Trim, 6)) & "',@CardName='" & SqlText(login_Company.Text.Substring(9, Len(pCompanyName) - 9)) & "',@Station='" & SqlText(login_Station.Text.Substring(14, Len(strstation) - 14)) & "',@Downloaded=0,@UserId='" & SqlText(login_user.Text.Substring(13, Len(usr) - 13)) & "',@CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
+                strQuery &= " exec SP_Inst_Master_Trans @TrandsType='U', @OrderNo='" & SqlText(OrderNo) & "',@ODate='" & SqlText(dtp_DocDate.Text) & "',@DeliveryDate='" & SqlText(dtp_DeliveryDate.Text) & "',@CardCode='" & SqlText(StrCardcode) & "',@CardName='" & SqlText(login_Company.Text.Substring(10, Len(pCompanyName) - 10)) & "',@Station='" & SqlText(login_Station.Text.Substring(14, Len(strstation) - 14)) & "',@Downloaded=0,@UserId='" & SqlText(login_user.Text.Substring(13, Len(usr) - 13)) & "',@CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
                 strQuery += vbCrLf
             End Using
             RunSP(strQuery)
@@ -225,7 +226,7 @@ Public Class CustomerDemandPage
                 Using command As New SqlCommand()
                     command.CommandType = CommandType.Text
 
-                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='I',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(2).Text & ", @CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
+                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='I',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(3).Text & ", @CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
                     strQuery += vbCrLf
                 End Using
 
@@ -240,7 +241,7 @@ Public Class CustomerDemandPage
                 Using command As New SqlCommand()
                     command.CommandType = CommandType.Text
 
-                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='U',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(2).Text & ", @CreateDate='" & Date.Now & "', @UpdateDate='" & Date.Now & "'"
+                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='U',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(3).Text & ", @CreateDate='" & Date.Now & "', @UpdateDate='" & Date.Now & "'"
                     strQuery += vbCrLf
                 End Using
 
@@ -255,7 +256,7 @@ Public Class CustomerDemandPage
                 Using command As New SqlCommand()
                     command.CommandType = CommandType.Text
 
-                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='D',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(2).Text & ", @CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
+                    strQuery &= "exec SP_Inst_Detail_Trans  @TrandsType='D',@OrderNo='" & SqlText(OrderNo) & "', @ItemCode='" & SqlText(GridView2.Rows(j).Cells(0).Text) & "',@ItemName='" & SqlText(GridView2.Rows(j).Cells(1).Text) & "',@Quantity=" & SqlNumber(field.Text) & ",@Rate=" & GridView2.Rows(j).Cells(3).Text & ", @CreateDate='" & Date.Now & "',@UpdateDate='" & Date.Now & "'"
                     strQuery += vbCrLf
                 End Using
 
@@ -290,7 +291,7 @@ Public Class CustomerDemandPage
         End If
     End Sub
     Protected Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
-        login_Station.Text = (CType(Web.HttpContext.Current.Session("STN"), String))
+        login_Station.Text = (CType(Web.HttpContext.Current.Session("Station"), String))
         login_user.Text = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), "12345")
 
         If txtFind.Text = String.Empty Or txtFind.Text = "" Then
@@ -410,7 +411,7 @@ Public Class CustomerDemandPage
         Return ItemCode
     End Function
     Protected Sub btnlogout_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnlogout.Click
-        Server.Transfer("LoginNew.aspx?", True)
+        Server.Transfer("mLoginNew.aspx?", True)
     End Sub
 
     Private Function CheckDemandPending() As Boolean

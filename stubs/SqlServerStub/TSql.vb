@@ -250,7 +250,7 @@ Public Class Engine
                 Dim sample = rows.Select(Function(r) r(column)).FirstOrDefault(Function(v) Not IsNull(v))
                 type = If(TypeOf sample Is Long, "INTEGER", If(TypeOf sample Is Double, "REAL", "TEXT"))
             End If
-            Dim scale = Regex.Match(type, ",\s*(\d+)")
+            Dim scale = Regex.Match(type, "_S(\d+)")
             scales(i) = If(scale.Success, CInt(scale.Groups(1).Value), If(type.Contains("MONEY"), 4, 0))
             If type.Contains("DATE") Then
                 kinds(i) = "D"
@@ -271,7 +271,7 @@ Public Class Engine
     End Sub
 
     ' CREATE TABLE: IDENTITY makes an INTEGER rowid key, text columns compare case-insensitively,
-    ' and triggers store date columns as DateFormat whatever text they were given.
+    ' decimal(p, s) keeps its scale in its type's name (SQLite reports no type's arguments), and triggers store date columns as DateFormat whatever text they were given.
     Private Function CreateTable(t As List(Of String)) As String
         t = New List(Of String)(t)
         Dim table = t(2)
@@ -285,6 +285,10 @@ Public Class Engine
             If depth = 1 AndAlso (t(i - 1) = "(" OrElse t(i - 1) = ",") AndAlso i + 1 < t.Count Then
                 Dim type = t(i + 1).ToUpper
                 If type.Contains("DATE") Then dates.Add(t(i))
+                If (type = "DECIMAL" OrElse type = "NUMERIC") AndAlso t(i + 2) = "(" AndAlso t(i + 4) = "," Then
+                    t(i + 1) = "DECIMAL_S" & t(i + 5)
+                    t.RemoveRange(i + 2, 5)
+                End If
                 If type.Contains("CHAR") OrElse type.Contains("TEXT") Then
                     Dim after = If(i + 2 < t.Count AndAlso t(i + 2) = "(", t.IndexOf(")", i + 2) + 1, i + 2)
                     t.InsertRange(after, {"COLLATE", "NOCASE"})
