@@ -387,7 +387,7 @@ Public Class CustomerDemandPage
             sku = row.Cells(2).Text
             price = Val(row.Cells(3).Text)
             qty = (TryCast(row.FindControl("Qty"), TextBox).Text)
-            grd = grd & GetItemCode(itemName) & "," & itemName & "," & sku & "," & GetItemprice(itemcode) & "," & qty & ";"
+            grd = grd & itemcode & "," & itemName & "," & sku & "," & GetItemprice(itemcode) & "," & qty & ";"
             SaleOrderCounter += 1
         Next
     End Sub
