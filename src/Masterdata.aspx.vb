@@ -31,6 +31,7 @@ Public Class Masterdata
         ComingFrom = Request.QueryString("ComingFrom")
         Unit_ = Decrypt(Request.QueryString("UNT"), "12345")
         Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), "12345")
+        LoginUser = Usr
         lbl_lOGIN.Text = "LOGIN USER :" & Usr & " | UNIT :" & Unit_ & " | Date: " & Current_Date & " | IP: " & Request.UserHostAddress
 
         Dim AddBeet As String
@@ -180,7 +181,7 @@ Public Class Masterdata
 
     End Sub
 
-    Private Sub CMB_Sector_TextChanged(sender As Object, e As EventArgs) Handles CMB_Sector.TextChanged
+    Private Sub CMB_Sector_TextChanged(sender As Object, e As EventArgs) Handles CMB_Sector.TextChanged, CMB_Sector.SelectedIndexChanged
         If Session(LoginUser) <> Nothing Then
             CMB_ParentDoc.Items.Clear()
 
@@ -306,7 +307,7 @@ Public Class Masterdata
 
     End Sub
 
-    Private Sub CMB_ParentDoc_TextChanged(sender As Object, e As EventArgs) Handles CMB_ParentDoc.TextChanged
+    Private Sub CMB_ParentDoc_TextChanged(sender As Object, e As EventArgs) Handles CMB_ParentDoc.TextChanged, CMB_ParentDoc.SelectedIndexChanged
         If Session(LoginUser) <> Nothing Then
 
             Dim dr As SqlDataReader = RunQry("SELECT U_ParentDocNum ParentDocnum,  [@DEMANMASTER].U_SMCode AS SCode, " _

@@ -32,7 +32,7 @@ Public Class Browser
         For i = 0 To values.Length - 1 Step 2
             form(values(i)) = values(i + 1)
         Next
-        form(button) = button
+        If button <> "" Then form(button) = button
         Dim action = WebUtility.HtmlDecode(Regex.Match(Page, "<form [^>]*action=""([^""]*)""").Groups(1).Value)
         Page = client.PostAsync(action.TrimStart("."c, "/"c), New FormUrlEncodedContent(form)).Result.Content.ReadAsStringAsync().Result
         Return Page
@@ -55,6 +55,11 @@ Public Class Browser
         Return Regex.Matches(table, "<tr>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().Skip(1).Select(
             Function(row) String.Join("|", Regex.Matches(row.Value, "<td>(?:<input [^>]*value=""([^""]*)""[^>]*>|([^<]*))</td>").Cast(Of Match)().Select(
                 Function(cell) WebUtility.HtmlDecode(cell.Groups(1).Value & cell.Groups(2).Value)))).ToList()
+    End Function
+
+    Public Function Options(id As String) As List(Of String)
+        Dim list = Regex.Match(Page, "<select name=""" & id & """.*?</select>", RegexOptions.Singleline).Value
+        Return Regex.Matches(list, "value=""([^""]*)""").Cast(Of Match)().Select(Function(m) WebUtility.HtmlDecode(m.Groups(1).Value)).ToList()
     End Function
 
     Public Shared Function Qty(row As Integer) As String
