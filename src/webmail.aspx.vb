@@ -11,7 +11,7 @@ Partial Public Class webmail
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-
+        SendOrderConfirmationEmail()
     End Sub
 
     Protected Sub SendOrderConfirmationEmail()
@@ -31,7 +31,7 @@ Partial Public Class webmail
         mailMessage.IsBodyHtml = True
 
         ' Create an SmtpClient instance
-        Dim smtpClient As New SmtpClient("smtpout.secureserver.net")
+        Dim smtpClient As New SmtpClient(ConfigurationManager.AppSettings("MailHost"))
 
         ' Set the port if required (some SMTP servers use a different port, e.g., 587 for TLS)
         smtpClient.Port = 465 ' For SSL/TLS
