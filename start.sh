@@ -12,8 +12,9 @@ dotnet build src -v q -nologo > "$RUN/build.log"
 dotnet build stubs/SqlServerStub -v q -nologo >> "$RUN/build.log"
 nohup dotnet stubs/SqlServerStub/bin/Debug/net10.0/SqlServerStub.dll 1433 db/schema.sql "${1:-db/sample.sql}" > "$RUN/sql.log" 2>&1 &
 echo $! > "$RUN/sql.pid"
-if [ ! -f "$RUN/smtp.pfx" ]; then  # the SMTP stand-in's certificate, trusted by this machine and Mono
-  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj /CN=localhost -addext subjectAltName=DNS:localhost \
+if [ ! -f "$RUN/smtp.pfx" ]; then  # the SMTP stand-in's certificate, trusted by this machine and Mono (a subject of its own, as Mono
+  # finds a trusted certificate by its subject)
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost/OU=stand-in $(date +%s)" -addext subjectAltName=DNS:localhost \
     -keyout "$RUN/smtp.key" -out "$RUN/smtp.crt" 2> /dev/null
   openssl pkcs12 -export -in "$RUN/smtp.crt" -inkey "$RUN/smtp.key" -out "$RUN/smtp.pfx" -passout pass:
   cp "$RUN/smtp.crt" /usr/local/share/ca-certificates/portal-smtp-stand-in.crt
