@@ -35,12 +35,14 @@ Public Class DispatchTests
     End Sub
 
     <Fact>
-    Public Sub OnlyAManagerLoginGoesBackTwoDays()
+    Public Sub AnOrdinaryLoginGoesBackOneDayAndOnlyAManagerLoginTwo()
         Dim twoDaysBack = Date.Today.AddDays(-2).ToString("yyyy-MM-dd")
         Dim clerk = LogIn("clerk")
         clerk.Press("Button2")
         clerk.Press("BTN_SETDATE", "C_Date", twoDaysBack)
         Assert.Equal({"Downtown--SEC1", "Harbour--SEC2"}, clerk.Options("CMB_Sector"))
+        clerk.Press("BTN_SETDATE", "C_Date", Date.Today.AddDays(-1).ToString("yyyy-MM-dd"))
+        Assert.Equal({"Downtown--SEC1"}, clerk.Options("CMB_Sector"))
         Dim manager = LogIn("mgrone")
         manager.Press("Button2")
         manager.Press("BTN_SETDATE", "C_Date", twoDaysBack)
