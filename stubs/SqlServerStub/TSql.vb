@@ -11,8 +11,7 @@ Public Class Engine
     ReadOnly procedures As New Dictionary(Of String, Procedure)(StringComparer.OrdinalIgnoreCase)
     Shared ReadOnly Keywords As New HashSet(Of String)({"SELECT", "INSERT", "UPDATE", "DELETE", "EXEC", "EXECUTE", "IF", "ELSE", "BEGIN", "END", "CREATE", "DROP"})
     Shared ReadOnly Functions As New Dictionary(Of String, String) From {
-        {"ISNULL", "ifnull"}, {"NCHAR", "char"}, {"RIGHT", "sqlright"}, {"LEN", "length"},
-        {"SCOPE_IDENTITY", "last_insert_rowid"}, {"GETDATE", "getdate"}, {"SUBSTRING", "substr"}}
+        {"ISNULL", "ifnull"}, {"NCHAR", "char"}, {"RIGHT", "sqlright"}, {"SCOPE_IDENTITY", "last_insert_rowid"}, {"GETDATE", "getdate"}}
     Const DateFormat As String = "yyyy-MM-dd HH:mm:ss"
 
     Private Class Statement
@@ -51,8 +50,6 @@ Public Class Engine
     Private Shared Function AddTo(part As String, n As Integer, d As Date) As Date
         Select Case part.ToLower
             Case "day", "dd", "d" : Return d.AddDays(n)
-            Case "month", "mm", "m" : Return d.AddMonths(n)
-            Case "year", "yy", "yyyy" : Return d.AddYears(n)
             Case "hour", "hh" : Return d.AddHours(n)
             Case Else : Return d.AddMinutes(n)
         End Select
