@@ -10,17 +10,18 @@ for f in "$RUN"/*.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; rm -f "
 [ "$1" = stop ] && exit 0
 dotnet build src -v q -nologo > "$RUN/build.log"
 dotnet build stubs/SqlServerStub -v q -nologo >> "$RUN/build.log"
+dotnet build stubs/SmtpStub -v q -nologo >> "$RUN/build.log"
 nohup dotnet stubs/SqlServerStub/bin/Debug/net10.0/SqlServerStub.dll 1433 db/schema.sql "${1:-db/sample.sql}" > "$RUN/sql.log" 2>&1 &
 echo $! > "$RUN/sql.pid"
-if [ ! -f "$RUN/smtp.pfx" ]; then  # the SMTP stand-in's certificate, trusted by this machine and Mono (a subject of its own, as Mono
-  # finds a trusted certificate by its subject)
+# The SMTP stand-in's certificate, trusted by this machine and so by Mono; each gets a subject of
+# its own, as Mono finds a trusted certificate by its subject.
+if [ ! -f "$RUN/smtp.pfx" ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost/OU=stand-in $(date +%s)" -addext subjectAltName=DNS:localhost \
     -keyout "$RUN/smtp.key" -out "$RUN/smtp.crt" 2> /dev/null
   openssl pkcs12 -export -in "$RUN/smtp.crt" -inkey "$RUN/smtp.key" -out "$RUN/smtp.pfx" -passout pass:
   cp "$RUN/smtp.crt" /usr/local/share/ca-certificates/portal-smtp-stand-in.crt
   update-ca-certificates > /dev/null
 fi
-dotnet build stubs/SmtpStub -v q -nologo >> "$RUN/build.log"
 # Mono's SmtpClient speaks TLS 1.0 only, which OpenSSL's defaults here refuse: the stand-in allows it.
 printf 'openssl_conf = init\n[init]\nssl_conf = ssl\n[ssl]\nsystem_default = tls\n[tls]\nMinProtocol = TLSv1\nCipherString = DEFAULT@SECLEVEL=0\n' > "$RUN/openssl.cnf"
 OPENSSL_CONF="$RUN/openssl.cnf" nohup dotnet stubs/SmtpStub/bin/Debug/net10.0/SmtpStub.dll 465 "$RUN/smtp.pfx" "$RUN/mail" > "$RUN/smtp.log" 2>&1 &
