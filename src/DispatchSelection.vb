@@ -14,11 +14,11 @@ Public Class DispatchSelection
         lblSalesman.Text = CType(Session("CSMCODE"), String)
         lblDriver.Text = CType(Session("CDRCODE"), String)
         lblParentDoc.Text = CType(Session("ParentDocnum"), String)
-        lblUnit.Text = Decrypt(Request.QueryString("UNT"), "12345")
-        lblUser.Text = Decrypt(Request.QueryString("USR"), "12345")
+        lblUnit.Text = Decrypt(Request.QueryString("UNT"), QueryKey)
+        lblUser.Text = Decrypt(Request.QueryString("USR"), QueryKey)
     End Sub
 
     Protected Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
-        Server.Transfer("Masterdata.aspx?ComingFrom=" & ComingFrom.Value & "&UNT=" & Encrypt(lblUnit.Text, "12345") & "&USR=" & Encrypt(lblUser.Text, "12345"), True)
+        Server.Transfer("Masterdata.aspx?ComingFrom=" & ComingFrom.Value & "&UNT=" & Encrypt(lblUnit.Text, QueryKey) & "&USR=" & Encrypt(lblUser.Text, QueryKey), True)
     End Sub
 End Class

@@ -7,6 +7,8 @@ Module GlobalModule
     Public Current_Date As String
     Public Units As String
     Public FILE_NAME As String
+    ' The key of the values that the pages hand on encrypted in their query strings.
+    Public ReadOnly QueryKey As String = ConfigurationManager.AppSettings("QueryKey")
     Dim ConnectionString As String
 
     Sub Main()

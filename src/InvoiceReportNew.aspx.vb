@@ -36,6 +36,6 @@ Public Class InvoiceReportNew
 
     Protected Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         Session("ONum") = Session("OrderNum")
-        Server.Transfer("CustomerDemandNew.aspx?ComingFrom=SaleOrder&ONum=" + Encrypt(CType(Session("OrderNum"), String), "12345") + "&STN=" + Encrypt(CType(Session("station"), String), "12345") + "&USR=" + Encrypt(CType(Session("usr"), String), "12345"), True)
+        Server.Transfer("CustomerDemandNew.aspx?ComingFrom=SaleOrder&ONum=" + Encrypt(CType(Session("OrderNum"), String), QueryKey) + "&STN=" + Encrypt(CType(Session("station"), String), QueryKey) + "&USR=" + Encrypt(CType(Session("usr"), String), QueryKey), True)
     End Sub
 End Class

@@ -72,8 +72,8 @@ Public Class CustomerDemandPage
             dtp_DocDate.Text = Date.Now.ToString("yyyy-MM-dd")
             dtp_DeliveryDate.Text = Date.Now.AddDays(1).ToString("yyyy-MM-dd")
             ComingFrom = Request.QueryString("ComingFrom")
-            login_Station.Text = Decrypt(Request.QueryString("STN"), "12345")
-            login_user.Text = Decrypt(Request.QueryString("USR"), "12345")
+            login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
+            login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             If Not txtFind.Text = String.Empty Then
                 Web.HttpContext.Current.Session("ONum") = txtFind.Text.ToString
             End If
@@ -92,8 +92,8 @@ Public Class CustomerDemandPage
             dtp_DeliveryDate.Text = Date.Now.AddDays(1).ToString("yyyy-MM-dd")
             ComingFrom = Request.QueryString("ComingFrom")
 
-            login_Station.Text = Decrypt(Request.QueryString("STN"), "12345")
-            login_user.Text = Decrypt(Request.QueryString("USR"), "12345")
+            login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
+            login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             login_Company.Text = sArray(0)
             StrCardcode = sArray(1)
             GetOrderNumber(txtFind.Text)
@@ -104,10 +104,10 @@ Public Class CustomerDemandPage
             dtp_DeliveryDate.Text = Date.Now.AddDays(1).ToString("yyyy-MM-dd")
             ComingFrom = Request.QueryString("ComingFrom")
 
-            login_Station.Text = Decrypt(Request.QueryString("STN"), "12345")
-            login_user.Text = Decrypt(Request.QueryString("USR"), "12345")
+            login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
+            login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             If (Request.QueryString("ONum") <> vbNullString) Then
-                txtFind.Text = Decrypt(Request.QueryString("ONum"), "12345")
+                txtFind.Text = Decrypt(Request.QueryString("ONum"), QueryKey)
             End If
 
             If Not txtFind.Text = String.Empty Then
@@ -121,15 +121,15 @@ Public Class CustomerDemandPage
             dtp_DocDate.Text = Date.Now.ToString("yyyy-MM-dd")
             dtp_DeliveryDate.Text = Date.Now.AddDays(1).ToString("yyyy-MM-dd")
             ComingFrom = Request.QueryString("ComingFrom")
-            login_Station.Text = Decrypt(Request.QueryString("STN"), "12345")
-            login_user.Text = Decrypt(Request.QueryString("USR"), "12345")
+            login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
+            login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             txtFind.Text = Session("ONum")
             login_Company.Text = sArray(0)
             StrCardcode = sArray(1)
         End If
         If IsPostBack = True And IsPendingDemand = False Then
-            login_Station.Text = Decrypt(Request.QueryString("STN"), "12345")
-            login_user.Text = Decrypt(Request.QueryString("USR"), "12345")
+            login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
+            login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             If Not txtFind.Text = String.Empty Then
                 ShowPopUpMsg("Need to Produce Current Order")
             Else
@@ -292,7 +292,7 @@ Public Class CustomerDemandPage
     End Sub
     Protected Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         login_Station.Text = (CType(Web.HttpContext.Current.Session("Station"), String))
-        login_user.Text = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), "12345")
+        login_user.Text = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), QueryKey)
 
         If txtFind.Text = String.Empty Or txtFind.Text = "" Then
             SaveData("Add")

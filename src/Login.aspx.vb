@@ -27,6 +27,6 @@ Partial Public Class Login
         End If
         Units = Unit.Text
         Session.Item(UserName.Text) = UserName.Text
-        Server.Transfer("Masterdata.aspx?ComingFrom=Login&UNT=" + Encrypt(Unit.Text, "12345") + "&USR=" + Encrypt(Trim(UserName.Text), "12345"), True)
+        Server.Transfer("Masterdata.aspx?ComingFrom=Login&UNT=" + Encrypt(Unit.Text, QueryKey) + "&USR=" + Encrypt(Trim(UserName.Text), QueryKey), True)
     End Sub
 End Class

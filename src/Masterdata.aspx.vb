@@ -29,8 +29,8 @@ Public Class Masterdata
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ComingFrom = Request.QueryString("ComingFrom")
-        Unit_ = Decrypt(Request.QueryString("UNT"), "12345")
-        Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), "12345")
+        Unit_ = Decrypt(Request.QueryString("UNT"), QueryKey)
+        Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), QueryKey)
         LoginUser = Usr
         lbl_lOGIN.Text = "LOGIN USER :" & Usr & " | UNIT :" & Unit_ & " | Date: " & Current_Date & " | IP: " & Request.UserHostAddress
 
@@ -158,7 +158,7 @@ Public Class Masterdata
         Session("Execution") = 0
         System.Web.HttpContext.Current.Session("UnitID") = Units
         System.Web.HttpContext.Current.Session("UsrID") = LoginUser
-        Server.Transfer("DispatchDetails.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, "12345") & "&USR=" & Encrypt(Usr, "12345"), True)
+        Server.Transfer("DispatchDetails.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, QueryKey) & "&USR=" & Encrypt(Usr, QueryKey), True)
 
     End Sub
 
@@ -255,7 +255,7 @@ Public Class Masterdata
             Session("DocDate") = Current_Date
             System.Web.HttpContext.Current.Session("DocDate") = Current_Date
             Session("Execution") = 0
-            Server.Transfer("ReturnnUnsold.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, "12345") & "&USR=" & Encrypt(Usr, "12345"), True)
+            Server.Transfer("ReturnnUnsold.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, QueryKey) & "&USR=" & Encrypt(Usr, QueryKey), True)
             ShowPopUpMsg("Return Unsold has been already processed or DSR has been generated")
         Else
 
@@ -270,7 +270,7 @@ Public Class Masterdata
             Session("DocDate") = Current_Date
             System.Web.HttpContext.Current.Session("DocDate") = Current_Date
             Session("Execution") = 0
-            Server.Transfer("ReturnnUnsold.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, "12345") & "&USR=" & Encrypt(Usr, "12345"), True)
+            Server.Transfer("ReturnnUnsold.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, QueryKey) & "&USR=" & Encrypt(Usr, QueryKey), True)
 
         End If
 
@@ -355,7 +355,7 @@ Public Class Masterdata
     End Sub
 
     Protected Sub BTN_SETDATE_Click(sender As Object, e As EventArgs) Handles BTN_SETDATE.Click
-        Dim tmpUnit As String = Decrypt(Request.QueryString("UNT"), "12345")
+        Dim tmpUnit As String = Decrypt(Request.QueryString("UNT"), QueryKey)
         If Not LoginUser.ToLower = "SuperUserA".ToLower And Not LoginUser.ToLower = "mgrone" And Not LoginUser.ToLower = "mgrtwo" And Not LoginUser.ToLower = "mgrthree" And Not LoginUser.ToLower = "mgrfour" And Not LoginUser.ToLower = "mgrfive" Then
             ShowPopUpMsg("User: " & LoginUser.ToLower & "Unit:" & Units & "  ;Reached for backDate")
             If CDate(C_Date.Text.ToString) = Date.Today.AddDays(-1) Then
@@ -421,8 +421,8 @@ Public Class Masterdata
         Session("Sector") = CMB_Sector.Text
 
         System.Web.HttpContext.Current.Session("Sector") = CMB_Sector.Text
-        Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), "12345")
-        Server.Transfer("TrayLedger.aspx?UNT=" & Encrypt(Unit_, "12345") & "&USR=" & Encrypt(Usr, "12345"), True)
+        Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), QueryKey)
+        Server.Transfer("TrayLedger.aspx?UNT=" & Encrypt(Unit_, QueryKey) & "&USR=" & Encrypt(Usr, QueryKey), True)
 
     End Sub
 

@@ -57,8 +57,8 @@ Partial Public Class mLoginNew
                 HttpContext.Current.Session("UsrID") = UserName.Text
                 If found = True Then
                     sdrNew1.Close()
-                    Dim UsernameEnc As String = Encrypt(Trim(UserName.Text), "12345")
-                    Server.Transfer("CustomerDemandNew.aspx?ComingFrom=mLoginNew&STN=" + Encrypt(StationName.SelectedItem.ToString, "12345") + "&USR=" + UsernameEnc, True)
+                    Dim UsernameEnc As String = Encrypt(Trim(UserName.Text), QueryKey)
+                    Server.Transfer("CustomerDemandNew.aspx?ComingFrom=mLoginNew&STN=" + Encrypt(StationName.SelectedItem.ToString, QueryKey) + "&USR=" + UsernameEnc, True)
                 End If
             End If
         Loop
