@@ -7,6 +7,7 @@ Public Class Masterdata
 
     Dim Usr As String
     Dim LoginUser As String
+    Dim AddBeet As String
     Private Sub Masterdata_InitComplete(sender As Object, e As EventArgs) Handles Me.InitComplete
 
     End Sub
@@ -32,9 +33,8 @@ Public Class Masterdata
         Unit_ = Decrypt(Request.QueryString("UNT"), QueryKey)
         Usr = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), QueryKey)
         LoginUser = Usr
-        lbl_lOGIN.Text = "LOGIN USER :" & Usr & " | UNIT :" & Unit_ & " | Date: " & Current_Date & " | IP: " & Request.UserHostAddress
+        lbl_lOGIN.Text = "LOGIN USER :" & Server.HtmlEncode(Usr) & " | UNIT :" & Server.HtmlEncode(Unit_) & " | Date: " & Current_Date & " | IP: " & Request.UserHostAddress
 
-        Dim AddBeet As String
         If Unit_.ToUpper = "Unit A".ToUpper Then
             AddBeet = "'209','439'"
         ElseIf Unit_.ToUpper = "UNIT B".ToUpper Then
@@ -255,7 +255,6 @@ Public Class Masterdata
             Session("DocDate") = Current_Date
             System.Web.HttpContext.Current.Session("DocDate") = Current_Date
             Session("Execution") = 0
-            Server.Transfer("ReturnnUnsold.aspx?ComingFrom=Login&UNT=" & Encrypt(Unit_, QueryKey) & "&USR=" & Encrypt(Usr, QueryKey), True)
             ShowPopUpMsg("Return Unsold has been already processed or DSR has been generated")
         Else
 
@@ -358,6 +357,7 @@ Public Class Masterdata
         Dim tmpUnit As String = Decrypt(Request.QueryString("UNT"), QueryKey)
         If Not LoginUser.ToLower = "SuperUserA".ToLower And Not LoginUser.ToLower = "mgrone" And Not LoginUser.ToLower = "mgrtwo" And Not LoginUser.ToLower = "mgrthree" And Not LoginUser.ToLower = "mgrfour" And Not LoginUser.ToLower = "mgrfive" Then
             ShowPopUpMsg("User: " & LoginUser.ToLower & "Unit:" & Units & "  ;Reached for backDate")
+            If Not IsDate(C_Date.Text) Then Exit Sub
             If CDate(C_Date.Text.ToString) = Date.Today.AddDays(-1) Then
             ElseIf CDate(C_Date.Text.ToString) = Date.Today Then
             Else
@@ -381,7 +381,7 @@ Public Class Masterdata
                                & "FROM         [@DEMANMASTER] LEFT OUTER JOIN " _
                                & "                       [@SECTOR] ON [@DEMANMASTER].U_SectorCode = [@SECTOR].Code " _
                                & "                       where u_demanddate = cast(cast('" & SqlText(Current_Date) & "'as varchar(11)) as datetime)" _
-                               & " and u_status = 'Open' and ([@sector].u_unit='" & SqlText(Units) & "' or [@sector].code='209' ) order by [@SECTOR].Name")
+                               & " and u_status = 'Open' and ([@sector].u_unit='" & SqlText(Units) & "' or [@sector].code in (" & AddBeet & ") ) order by [@SECTOR].Name")
                 Do While dr.Read()
                     CMB_Sector.Items.Add(dr("Name") + "--" + dr("code"))
                 Loop
@@ -391,7 +391,7 @@ Public Class Masterdata
                 CMB_ParentDoc.Height = CMB_Sector.Height
                 CMB_ParentDoc.Items.Add("-")
                 CMB_ParentDoc.Text = "-"
-                lbl_lOGIN.Text = "LOGIN USER :" + LoginUser + " | UNIT :" & Units & " | Date: " & Current_Date
+                lbl_lOGIN.Text = "LOGIN USER :" + Server.HtmlEncode(LoginUser) + " | UNIT :" & Server.HtmlEncode(Units) & " | Date: " & Current_Date
 
         End If
         BTN_Detail.Enabled = True
@@ -402,6 +402,7 @@ Public Class Masterdata
     Protected Sub C_Date_TextChanged(sender As Object, e As EventArgs) Handles C_Date.TextChanged
 
         If Not LoginUser.ToLower = "SuperUserA".ToLower And Not LoginUser.ToLower = "mgrone" And Not LoginUser.ToLower = "mgrtwo" And Not LoginUser.ToLower = "mgrthree" And Not LoginUser.ToLower = "mgrfour" And Not LoginUser.ToLower = "mgrfive" Then
+            If Not IsDate(C_Date.Text) Then Exit Sub
             If CDate(C_Date.Text.ToString) = Date.Today.AddDays(-1) Then
             ElseIf CDate(C_Date.Text.ToString) = Date.Today Then
             Else

@@ -27,6 +27,6 @@ INSERT INTO [@DEMANMASTER] (U_Docnum, U_ParentDocNum, U_SectorCode, U_SMCode, U_
     ('DM1', 'PD1', 'SEC1', 'S001', 'D001', CAST(GETDATE() AS date), 'Open', 'Unit A', 0, 0, 0),
     ('DM2', 'PD2', 'SEC1', 'S002', 'D002', CAST(GETDATE() AS date), 'Open', 'Unit A', 0, 0, 0),
     ('DM3', 'PD3', 'SEC2', 'S002', 'D002', CAST(GETDATE() AS date), 'Open', 'Unit A', 0, 0, 0),
-    ('DM4', 'PD4', 'SEC9', 'S001', 'D001', CAST(GETDATE() AS date), 'Open', 'Unit B', 0, 0, 0),
+    ('PD4', 'PD4', 'SEC9', 'S001', 'D001', CAST(GETDATE() AS date), 'Open', 'Unit B', 0, 0, 1),
     ('DM5', 'PD5', 'SEC2', 'S001', 'D002', DATEADD(day, -2, CAST(GETDATE() AS date)), 'Open', 'Unit A', 0, 0, 0),
     ('DM6', 'PD6', 'SEC1', 'S001', 'D001', DATEADD(day, -1, CAST(GETDATE() AS date)), 'Open', 'Unit A', 0, 0, 0)

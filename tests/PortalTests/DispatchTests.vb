@@ -1,10 +1,10 @@
 Imports Xunit
 
 Public Class DispatchTests
-    Private Shared Function LogIn(user As String, Optional password As String = "pass") As Browser
+    Private Shared Function LogIn(user As String, Optional password As String = "pass", Optional unit As String = "Unit A") As Browser
         Dim browser As New Browser()
         browser.Open("Login.aspx")
-        browser.Press("btnlogin", "UserName", user, "pwd", password, "Unit", "Unit A")
+        browser.Press("btnlogin", "UserName", user, "pwd", password, "Unit", unit)
         Return browser
     End Function
 
@@ -60,6 +60,18 @@ Public Class DispatchTests
             browser.Press("btnBack")
             Assert.Equal({"Downtown--SEC1", "Harbour--SEC2"}, browser.Options("CMB_Sector"))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ReturnUnsoldIsRefusedOnceTheDsrIsPrintedExceptToAManager()
+        Dim clerk = LogIn("clerk", unit:="Unit B")
+        clerk.Press("Button1")
+        Assert.Contains("Return Unsold has been already processed or DSR has been generated", clerk.Press("BTN_RetnUnsold"))
+        Assert.Equal("", clerk.Value("lblSector"))
+        Dim manager = LogIn("mgrone", unit:="Unit B")
+        manager.Press("Button1")
+        manager.Press("BTN_RetnUnsold")
+        Assert.Equal("Hills--SEC9", manager.Value("lblSector"))
     End Sub
 
     <Fact>
