@@ -52,6 +52,8 @@ Public Class CustomerDemandPage
         If pCompanyName = String.Empty Then
             StrCardcode = RunScalare("select top 1 companyid from [Inst_User_tab] where [BranchID]='" & SqlText(login_Station.Text) & "'")
             pCompanyName = RunScalare("select [CardName] from [dbo].[OCRD] where CardCode='" & SqlText(StrCardcode) & "'")
+            sArray(0) = pCompanyName
+            sArray(1) = StrCardcode
         Else
             Dim test As String = pCompanyName
             If pCompanyName.IndexOf("---") <> -1 Then
@@ -386,7 +388,7 @@ Public Class CustomerDemandPage
             itemName = row.Cells(1).Text
             sku = row.Cells(2).Text
             price = Val(row.Cells(3).Text)
-            qty = (TryCast(row.FindControl("Qty"), TextBox).Text)
+            qty = Val(TryCast(row.FindControl("Qty"), TextBox).Text)
             grd = grd & itemcode & "," & itemName & "," & sku & "," & GetItemprice(itemcode) & "," & qty & ";"
             SaleOrderCounter += 1
         Next
@@ -495,6 +497,7 @@ Public Class CustomerDemandPage
             RunSP("Delete From [Inst_Order_Master] where CardCode=(select  top 1 CardCode  from OCRD where CardName='" & SqlText(login_Company.Text.Trim) & "') and orderNo='" & SqlText(txtFind.Text.Trim) & "'")
             success = False
         End If
+        rdr.Close()
         Return success
     End Function
     Private Function SqlText(ByVal value As String) As String
@@ -504,7 +507,7 @@ Public Class CustomerDemandPage
         Return value.Replace("'", "''")
     End Function
     Private Function SqlNumber(ByVal value As String) As String
-        Return Decimal.Parse(value.Trim(), NumberStyles.Float, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture)
+        Return Val(value).ToString(CultureInfo.InvariantCulture)
     End Function
 
 End Class

@@ -1,13 +1,15 @@
 -- The tests' data: each test logs in as a user of its own.
 INSERT INTO OCRD (CardCode, CardName) VALUES ('CL0001', 'Test Customer'), ('S001', 'Sam Seller'), ('D001', 'Dan Driver'),
-    ('S002', 'Sara Seller'), ('D002', 'Dora Driver')
+    ('S002', 'Sara Seller'), ('D002', 'Dora Driver'),
+    ('CL0002', '')
 INSERT INTO Inst_User_tab (UID, Password, CompanyId, BranchID) VALUES ('tuser', 'tpass', 'CL0001', 'Main Station'),
     ('saver', 'pass', 'CL0001', 'Main Station'), ('updater', 'pass', 'CL0001', 'Main Station'), ('finder', 'pass', 'CL0001', 'Main Station'),
     ('pender', 'pass', 'CL0001', 'Main Station'), ('empty', 'pass', 'CL0001', 'Main Station'), ('viewer', 'pass', 'CL0001', 'Side Station'),
-    ('clerk', 'pass', NULL, NULL), ('mgrone', 'pass', NULL, NULL)
+    ('clerk', 'pass', NULL, NULL), ('mgrone', 'pass', NULL, NULL),
+    ('nameless', 'pass', 'CL0002', 'Blank Station')
 INSERT INTO OITM (ItemCode, ItemName, SalUnitMsr) VALUES ('IT1', 'Plain Loaf', 'Pack'), ('IT2', 'Rye Loaf', 'Pack'), ('IT3', 'Cream Bun', 'Box')
 INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES ('IT1', 1, 2.50), ('IT2', 1, 3.00), ('IT3', 1, 12.75), ('IT3', 2, 99)
-INSERT INTO OSCN (CardCode, ItemCode, Substitute) VALUES ('CL0001', 'IT1', '2'), ('CL0001', 'IT2', '1'), ('CL0001', 'IT3', '10')
+INSERT INTO OSCN (CardCode, ItemCode, Substitute) VALUES ('CL0001', 'IT1', '2'), ('CL0001', 'IT2', '1'), ('CL0001', 'IT3', '10'), ('CL0002', 'IT1', '1')
 -- Orders of today: 1 (updater) and 2 (finder, downloaded) made in the morning; 3 (pender) and 4 (empty, no lines) after 12:01.
 INSERT INTO Inst_Order_Master (ODate, DeliveryDate, CardCode, CardName, Station, Downloaded, UserId, CreateDate, UpdateDate) VALUES
     (CAST(GETDATE() AS date), DATEADD(day, 1, CAST(GETDATE() AS date)), 'CL0001', 'Test Customer', 'Main Station', 0, 'updater',

@@ -6,13 +6,16 @@ Public Class DemandTests
         Dim browser As New Browser()
         browser.LogIn("tuser", "tpass")
         Assert.Equal({"IT2|RYE LOAF|PACK|3.00|0", "IT1|PLAIN LOAF|PACK|2.50|0", "IT3|CREAM BUN|BOX|12.75|0"}, browser.Rows())
+        Dim nameless As New Browser()
+        nameless.LogIn("nameless", "pass")
+        Assert.Equal({"IT1|PLAIN LOAF|PACK|2.50|0"}, nameless.Rows())
     End Sub
 
     <Fact>
     Public Sub SavingANewDemandStoresItsMasterAndLines()
         Dim browser As New Browser()
         browser.LogIn("saver", "pass")
-        browser.Press("btnSave", Browser.Qty(0), "4", Browser.Qty(1), "0", Browser.Qty(2), "1")
+        browser.Press("btnSave", Browser.Qty(0), "4", Browser.Qty(1), "", Browser.Qty(2), "1")
         Dim orderNo = browser.Value("txtFind")
         Assert.NotEqual("", orderNo)
         Assert.Equal({"CL0001|Test Customer|Main Station|saver|0"},

@@ -5,7 +5,7 @@ Public Class PreviewTests
     Public Sub PreviewShowsAmountsAndTotalAndTheOrderComesBackToBeSaved()
         Dim browser As New Browser()
         browser.LogIn("viewer", "pass")
-        browser.Press("Button1", Browser.Qty(0), "2", Browser.Qty(1), "0", Browser.Qty(2), "3")
+        browser.Press("Button1", Browser.Qty(0), "2", Browser.Qty(1), "", Browser.Qty(2), "3")
         Assert.Equal({"IT2|RYE LOAF|PACK|3.00|2|6.00", "IT1|PLAIN LOAF|PACK|2.50|0|0.00", "IT3|CREAM BUN|BOX|12.75|3|38.25"}, browser.Rows("GridView1"))
         Assert.Equal("44.25", browser.Value("lblTotal"))
 
