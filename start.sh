@@ -24,7 +24,7 @@ if [ ! -f "$RUN/smtp.pfx" ]; then
 fi
 # Mono's SmtpClient speaks TLS 1.0 only, which OpenSSL's defaults here refuse: the stand-in allows it.
 printf 'openssl_conf = init\n[init]\nssl_conf = ssl\n[ssl]\nsystem_default = tls\n[tls]\nMinProtocol = TLSv1\nCipherString = DEFAULT@SECLEVEL=0\n' > "$RUN/openssl.cnf"
-OPENSSL_CONF="$RUN/openssl.cnf" nohup dotnet stubs/SmtpStub/bin/Debug/net10.0/SmtpStub.dll 465 "$RUN/smtp.pfx" "$RUN/mail" > "$RUN/smtp.log" 2>&1 &
+OPENSSL_CONF="$RUN/openssl.cnf" nohup dotnet stubs/SmtpStub/bin/Debug/net10.0/SmtpStub.dll 587 "$RUN/smtp.pfx" "$RUN/mail" > "$RUN/smtp.log" 2>&1 &
 echo $! > "$RUN/smtp.pid"
 for i in $(seq 30); do grep -q listening "$RUN/sql.log" && grep -q listening "$RUN/smtp.log" && break; sleep 1; done
 cat > "$RUN/nginx.conf" <<CONF

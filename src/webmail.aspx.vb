@@ -15,31 +15,31 @@ Partial Public Class webmail
     End Sub
 
     Protected Sub SendOrderConfirmationEmail()
-        Dim mailMessage As New MailMessage()
-        mailMessage.From = New MailAddress("onlineorder@shop.example")
+        Using mailMessage As New MailMessage()
+            mailMessage.From = New MailAddress("onlineorder@shop.example")
 
-        ' Add recipient(s)
-        mailMessage.To.Add("recipient@mail.example")
+            ' Add recipient(s)
+            mailMessage.To.Add("recipient@mail.example")
 
-        ' Set the subject
-        mailMessage.Subject = "Order Confirmation"
+            ' Set the subject
+            mailMessage.Subject = "Order Confirmation"
 
-        Dim body As String = "SYSTEM EMAIL"
+            Dim body As String = "SYSTEM EMAIL"
 
-        ' Set the body and enable HTML emails
-        mailMessage.Body = body
-        mailMessage.IsBodyHtml = True
+            ' Set the body and enable HTML emails
+            mailMessage.Body = body
+            mailMessage.IsBodyHtml = True
 
-        ' Create an SmtpClient instance
-        Dim smtpClient As New SmtpClient(ConfigurationManager.AppSettings("MailHost"))
+            ' Create an SmtpClient instance
+            Using smtpClient As New SmtpClient(ConfigurationManager.AppSettings("MailHost"))
+                ' Set the port: SmtpClient speaks explicit TLS (STARTTLS), which port 587 offers, not the implicit SSL of port 465
+                smtpClient.Port = 587 ' For STARTTLS
 
-        ' Set the port if required (some SMTP servers use a different port, e.g., 587 for TLS)
-        smtpClient.Port = 465 ' For SSL/TLS
-
-        smtpClient.Credentials = New NetworkCredential("onlineorder@shop.example", "<SMTP_PASSWORD>")
-        smtpClient.EnableSsl = True
-        ' Send the email
-        smtpClient.Send(mailMessage)
-
+                smtpClient.Credentials = New NetworkCredential("onlineorder@shop.example", "<SMTP_PASSWORD>")
+                smtpClient.EnableSsl = True
+                ' Send the email
+                smtpClient.Send(mailMessage)
+            End Using
+        End Using
     End Sub
 End Class
