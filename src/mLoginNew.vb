@@ -49,8 +49,10 @@ Partial Public Class mLoginNew
                 Session.Item(UserName.Text) = UserName.Text
 
                 Call CompanyName(UserName.Text)
+                If Customer.SelectedItem Is Nothing Then found = False : Exit Do
                 pCompanyName = Customer.SelectedItem.ToString
                 Call Company_StationName(Customer.Text, UserName.Text)
+                If StationName.SelectedItem Is Nothing Then found = False : Exit Do
                 pStationName = StationName.SelectedItem.ToString
                 HttpContext.Current.Session("CustomerName") = pCompanyName
                 HttpContext.Current.Session("Station") = pStationName
