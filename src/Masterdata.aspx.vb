@@ -147,7 +147,7 @@ Public Class Masterdata
 
 
 
-    Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles BTN_Detail.Click
+    Protected Sub BTN_Detail_Click(sender As Object, e As EventArgs) Handles BTN_Detail.Click
         Session("Sector") = CMB_Sector.Text
         Session("DocDate") = Current_Date
         System.Web.HttpContext.Current.Session("DocDate") = Current_Date
@@ -229,7 +229,7 @@ Public Class Masterdata
 
     End Sub
 
-    Protected Sub BTN_Detail0_Click(sender As Object, e As EventArgs) Handles BTN_RetnUnsold.Click
+    Protected Sub BTN_RetnUnsold_Click(sender As Object, e As EventArgs) Handles BTN_RetnUnsold.Click
         Dim cash As Decimal
         Dim cheque As Decimal
         Dim U_DsrPrnted As Integer = 0
@@ -276,7 +276,7 @@ Public Class Masterdata
 
     End Sub
 
-    Protected Sub Button1_Click1(sender As Object, e As EventArgs) Handles Button1.Click
+    Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         If Session(LoginUser) <> Nothing Then
             CMB_ParentDoc.Items.Clear()
             Dim dr As SqlDataReader = RunQry("SELECT U_ParentDocNum ParentDocnum,  [@DEMANMASTER].U_SMCode AS SCode, " _

@@ -135,6 +135,6 @@ Partial Public Class mLoginNew
         End Try
     End Sub
 
-    Protected Sub Customer_SelectedIndexChanged(sender As Object, e As EventArgs) Handles StationName.SelectedIndexChanged
+    Protected Sub StationName_SelectedIndexChanged(sender As Object, e As EventArgs) Handles StationName.SelectedIndexChanged
     End Sub
 End Class
