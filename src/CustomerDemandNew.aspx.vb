@@ -368,7 +368,7 @@ Public Class CustomerDemandPage
             txtFind.Text = String.Empty
         End If
         Web.HttpContext.Current.Session("OrderNum") = txtFind.Text
-        GetdatefromgridVeiw()
+        GetDataFromGridView()
         Web.HttpContext.Current.Session("Grid") = grd
         Server.Transfer("InvoiceReportNew.aspx?ComingFrom=OrdrFrm&OrderNo=" + txtFind.Text, True)
     End Sub
@@ -376,7 +376,7 @@ Public Class CustomerDemandPage
 
     End Sub
 
-    Private Sub GetdatefromgridVeiw()
+    Private Sub GetDataFromGridView()
         Dim SaleOrderCounter As Integer = 0
         Dim itemcode As String
         Dim itemName As String
@@ -457,33 +457,33 @@ Public Class CustomerDemandPage
         Dim dcItemName As New DataColumn("ItemName")
         dcItemName.DataType = System.Type.GetType("System.String")
         Dim dcSku As New DataColumn("SKU")
-        dcItemName.DataType = System.Type.GetType("System.String")
+        dcSku.DataType = System.Type.GetType("System.String")
         Dim dcPrice As New DataColumn("Price")
         dcPrice.DataType = System.Type.GetType("System.Decimal")
-        Dim dsQty As New DataColumn("Quantity")
-        dsQty.DataType = System.Type.GetType("System.Int32")
+        Dim dcQty As New DataColumn("Quantity")
+        dcQty.DataType = System.Type.GetType("System.Int32")
 
         'Add columns to the table
         dtItem.Columns.Add(dcItemCode)
         dtItem.Columns.Add(dcItemName)
         dtItem.Columns.Add(dcSku)
         dtItem.Columns.Add(dcPrice)
-        dtItem.Columns.Add(dsQty)
+        dtItem.Columns.Add(dcQty)
         'Create a new row
         Dim gridText As String = Web.HttpContext.Current.Session("Grid")
         Dim strgrd() As String = gridText.Split(New Char() {";"c})
 
         For i As Integer = 0 To strgrd.Length - 2
             Dim drw As DataRow = dtItem.NewRow
-            Dim psku() As String = strgrd(i).Split(New Char() {","c})
+            Dim fields() As String = strgrd(i).Split(New Char() {","c})
 
-            For m As Integer = 0 To psku.Length - 1
+            For m As Integer = 0 To fields.Length - 1
 
-                drw("Itemcode") = psku(0)
-                drw("ItemName") = psku(1)
-                drw("SKU") = psku(2)
-                drw("price") = psku(3)
-                drw("Quantity") = psku(4)
+                drw("Itemcode") = fields(0)
+                drw("ItemName") = fields(1)
+                drw("SKU") = fields(2)
+                drw("price") = fields(3)
+                drw("Quantity") = fields(4)
 
             Next
             dtItem.Rows.Add(drw)
