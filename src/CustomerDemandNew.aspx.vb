@@ -55,9 +55,8 @@ Public Class CustomerDemandPage
             sArray(0) = pCompanyName
             sArray(1) = StrCardcode
         Else
-            Dim test As String = pCompanyName
             If pCompanyName.IndexOf("---") <> -1 Then
-                sArray = Split(test, "---")
+                sArray = Split(pCompanyName, "---")
             Else
                 sArray(0) = pCompanyName
                 sArray(1) = RunScalare("select CardCode from [dbo].[OCRD] where CardName='" & SqlText(pCompanyName.Trim) & "'")
@@ -77,7 +76,7 @@ Public Class CustomerDemandPage
             login_Station.Text = Decrypt(Request.QueryString("STN"), QueryKey)
             login_user.Text = Decrypt(Request.QueryString("USR"), QueryKey)
             If Not txtFind.Text = String.Empty Then
-                Web.HttpContext.Current.Session("ONum") = txtFind.Text.ToString
+                Web.HttpContext.Current.Session("ONum") = txtFind.Text
             End If
             login_Company.Text = sArray(0)
             StrCardcode = sArray(1)
@@ -88,7 +87,7 @@ Public Class CustomerDemandPage
             LoadItem()
         ElseIf Not IsPostBack And IsPendingDemand = True And Request.QueryString("ComingFrom") <> "SaleOrder" Then
             If Not txtFind.Text = String.Empty Then
-                Web.HttpContext.Current.Session("ONum") = txtFind.Text.ToString
+                Web.HttpContext.Current.Session("ONum") = txtFind.Text
             End If
             dtp_DocDate.Text = Date.Now.ToString("yyyy-MM-dd")
             dtp_DeliveryDate.Text = Date.Now.AddDays(1).ToString("yyyy-MM-dd")
@@ -113,7 +112,7 @@ Public Class CustomerDemandPage
             End If
 
             If Not txtFind.Text = String.Empty Then
-                Web.HttpContext.Current.Session("ONum") = txtFind.Text.ToString
+                Web.HttpContext.Current.Session("ONum") = txtFind.Text
             End If
             login_Company.Text = sArray(0)
             StrCardcode = sArray(1)
@@ -142,15 +141,14 @@ Public Class CustomerDemandPage
 
     End Sub
     Public Sub ShowPopUpMsg(ByVal msg As String)
-        Dim StrMsg As String = msg
         Dim stb As New StringBuilder()
         stb.Append("<script type = 'text/javascript'>")
         stb.Append("window.onload=function(){")
         stb.Append("return confirm('")
-        stb.Append(StrMsg)
+        stb.Append(msg)
         stb.Append("')};")
         stb.Append("</script>")
-        ClientScript.RegisterClientScriptBlock(Me.[GetType](), "alert", stb.ToString())
+        ClientScript.RegisterClientScriptBlock(Me.GetType(), "alert", stb.ToString())
     End Sub
     Private Sub SaveData(ByVal action As String)
         Mastertable(action)
@@ -293,7 +291,7 @@ Public Class CustomerDemandPage
         End If
     End Sub
     Protected Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
-        login_Station.Text = (CType(Web.HttpContext.Current.Session("Station"), String))
+        login_Station.Text = CType(Web.HttpContext.Current.Session("Station"), String)
         login_user.Text = Decrypt(Replace(Request.QueryString("USR"), " ", "+"), QueryKey)
 
         If txtFind.Text = String.Empty Or txtFind.Text = "" Then
@@ -377,20 +375,16 @@ Public Class CustomerDemandPage
     End Sub
 
     Private Sub GetDataFromGridView()
-        Dim SaleOrderCounter As Integer = 0
         Dim itemcode As String
         Dim itemName As String
         Dim sku As String
-        Dim price As Decimal
         Dim qty As Integer
         For Each row As GridViewRow In GridView2.Rows
             itemcode = row.Cells(0).Text
             itemName = row.Cells(1).Text
             sku = row.Cells(2).Text
-            price = Val(row.Cells(3).Text)
             qty = Val(TryCast(row.FindControl("Qty"), TextBox).Text)
             grd = grd & itemcode & "," & itemName & "," & sku & "," & GetItemprice(itemcode) & "," & qty & ";"
-            SaleOrderCounter += 1
         Next
     End Sub
     Private Function GetItemprice(ByVal itemcode As String) As Decimal

@@ -165,8 +165,8 @@ Public Class Masterdata
 
 
     Private Sub Page_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreInit
-        Dim screenHeight As Integer = CInt(Request.Browser.ScreenPixelsHeight)
-        Dim screenWidth As Integer = CInt(Request.Browser.ScreenPixelsWidth)
+        Dim screenHeight As Integer = Request.Browser.ScreenPixelsHeight
+        Dim screenWidth As Integer = Request.Browser.ScreenPixelsWidth
         form1.Style.Value = "width: " & screenWidth & "px; height: " & screenHeight & "px"
         CMB_ParentDoc.Height = CMB_Sector.Height
         System.Web.HttpContext.Current.Session("UnitID") = Units
@@ -358,8 +358,8 @@ Public Class Masterdata
         If Not LoginUser.ToLower = "SuperUserA".ToLower And Not LoginUser.ToLower = "mgrone" And Not LoginUser.ToLower = "mgrtwo" And Not LoginUser.ToLower = "mgrthree" And Not LoginUser.ToLower = "mgrfour" And Not LoginUser.ToLower = "mgrfive" Then
             ShowPopUpMsg("User: " & LoginUser.ToLower & "Unit:" & Units & "  ;Reached for backDate")
             If Not IsDate(C_Date.Text) Then Exit Sub
-            If CDate(C_Date.Text.ToString) = Date.Today.AddDays(-1) Then
-            ElseIf CDate(C_Date.Text.ToString) = Date.Today Then
+            If CDate(C_Date.Text) = Date.Today.AddDays(-1) Then
+            ElseIf CDate(C_Date.Text) = Date.Today Then
             Else
 
                 Exit Sub
@@ -369,7 +369,7 @@ Public Class Masterdata
             ShowPopUpMsg("Jumped for backDate")
 
         End If
-        Current_Date = C_Date.Text.ToString
+        Current_Date = C_Date.Text
         C_Date.Visible = False
         BTN_SETDATE.Visible = False
 
@@ -403,15 +403,15 @@ Public Class Masterdata
 
         If Not LoginUser.ToLower = "SuperUserA".ToLower And Not LoginUser.ToLower = "mgrone" And Not LoginUser.ToLower = "mgrtwo" And Not LoginUser.ToLower = "mgrthree" And Not LoginUser.ToLower = "mgrfour" And Not LoginUser.ToLower = "mgrfive" Then
             If Not IsDate(C_Date.Text) Then Exit Sub
-            If CDate(C_Date.Text.ToString) = Date.Today.AddDays(-1) Then
-            ElseIf CDate(C_Date.Text.ToString) = Date.Today Then
+            If CDate(C_Date.Text) = Date.Today.AddDays(-1) Then
+            ElseIf CDate(C_Date.Text) = Date.Today Then
             Else
 
                 Exit Sub
             End If
         Else
             If LoginUser.ToLower = "SuperUserA".ToLower Or LoginUser.ToLower = "mgrone" Or LoginUser.ToLower = "mgrtwo" Or LoginUser.ToLower = "mgrthree" Or LoginUser.ToLower = "mgrfour" Or LoginUser.ToLower = "mgrfive" Then
-                Current_Date = C_Date.Text.ToString
+                Current_Date = C_Date.Text
 
             End If
         End If

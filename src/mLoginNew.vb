@@ -15,19 +15,17 @@ Partial Public Class mLoginNew
     Private pStationName As String
     Private LoginUser As String
     Public Sub ShowPopUpMsg(ByVal msg As String)
-        Dim strScript As String = msg
         Dim sb As New StringBuilder()
         sb.Append("<script type = 'text/javascript'>")
         sb.Append("window.onload=function(){")
         sb.Append("return confirm('")
-        sb.Append(strScript)
+        sb.Append(msg)
         sb.Append("')};")
         sb.Append("</script>")
-        ClientScript.RegisterClientScriptBlock(Me.[GetType](), "alert", sb.ToString())
+        ClientScript.RegisterClientScriptBlock(Me.GetType(), "alert", sb.ToString())
     End Sub
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim Path As String = Server.MapPath("")
-        FILE_NAME = Path + "\Info.Inf"
+        FILE_NAME = Server.MapPath("") + "\Info.Inf"
         Current_Date = Format(Today, "yyyy/MMM/dd")
         Main()
     End Sub
@@ -59,8 +57,7 @@ Partial Public Class mLoginNew
                 HttpContext.Current.Session("UsrID") = UserName.Text
                 If found = True Then
                     sdrNew1.Close()
-                    Dim UsernameEnc As String = Encrypt(Trim(UserName.Text), QueryKey)
-                    Server.Transfer("CustomerDemandNew.aspx?ComingFrom=mLoginNew&STN=" + Encrypt(StationName.SelectedItem.ToString, QueryKey) + "&USR=" + UsernameEnc, True)
+                    Server.Transfer("CustomerDemandNew.aspx?ComingFrom=mLoginNew&STN=" + Encrypt(StationName.SelectedItem.ToString, QueryKey) + "&USR=" + Encrypt(Trim(UserName.Text), QueryKey), True)
                 End If
             End If
         Loop

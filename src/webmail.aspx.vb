@@ -24,10 +24,8 @@ Partial Public Class webmail
             ' Set the subject
             mailMessage.Subject = "Order Confirmation"
 
-            Dim body As String = "SYSTEM EMAIL"
-
             ' Set the body and enable HTML emails
-            mailMessage.Body = body
+            mailMessage.Body = "SYSTEM EMAIL"
             mailMessage.IsBodyHtml = True
 
             ' Create an SmtpClient instance
